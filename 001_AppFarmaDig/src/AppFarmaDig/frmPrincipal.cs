@@ -725,10 +725,10 @@ namespace AppFarmaDig
                 return false;
             }
 
-            if (!File.Exists(myPath + "\\" + "Ionic.Zip.dll"))
+            if (!File.Exists(myPath + "\\" + "DotNetZip.dll"))
             {
                 MessageBox.Show(this,
-                    "Arquivo:\r" + myPath + "\\" + "Ionic.Zip.dll Não Localizado", "ERRO",
+                    "Arquivo:\r" + myPath + "\\" + "DotNetZip.dll Não Localizado", "ERRO",
                     MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 return false;
             }
