@@ -60,6 +60,23 @@ namespace AppFarmaDig.Tests
             Param.dtUltAtualiz = "01/12/2026 10:00:00";
         }
 
+        /// <summary>
+        /// Runs a test body on a thread of its own, as the program runs on its UI thread: its
+        /// message queue, timers and the quit message of Application.Exit stay with it. Replies of
+        /// the Http* methods arrive on the thread pool: Mono's WinForms context would send them to
+        /// the thread that made the first form.
+        /// </summary>
+        public static void Isolado(Action corpo)
+        {
+            WindowsFormsSynchronizationContext.AutoInstall = false;
+            Exception erro = null;
+            var t = new Thread(() => { try { corpo(); } catch (Exception ex) { erro = ex; } });
+            t.SetApartmentState(ApartmentState.STA);
+            t.Start();
+            t.Join();
+            if (erro != null) System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(erro).Throw();
+        }
+
         public OperacoesBD Banco(string banco = "MCDados") => new OperacoesBD(Sql, banco, "teste", "teste");
 
         /// <summary>Under Mono, File.Exists sees "C:\MelnoTix\Config.ini" as one file of that name in the working folder, and StreamReader as C:/MelnoTix/Config.ini.</summary>
@@ -67,7 +84,7 @@ namespace AppFarmaDig.Tests
         {
             Directory.CreateDirectory(Path.Combine(Temp, "C:", "MelnoTix"));
             File.WriteAllText(Path.Combine(Temp, "config.tmp"), servidor + "\r\n");
-            File.Copy(Path.Combine(Temp, "config.tmp"), Path.Combine(Temp, "C:", "MelnoTix", "Config.ini"));
+            File.Copy(Path.Combine(Temp, "config.tmp"), Path.Combine(Temp, "C:", "MelnoTix", "Config.ini"), true);
             Process.Start(new ProcessStartInfo("cp", "config.tmp \"C:\\MelnoTix\\Config.ini\"") { UseShellExecute = false }).WaitForExit();
         }
 
@@ -121,6 +138,7 @@ namespace AppFarmaDig.Tests
 
         public void Dispose()
         {
+            foreach (var form in Application.OpenForms.Cast<Form>().ToList()) form.Dispose();
             foreach (var p in servidores) { try { p.Kill(); p.WaitForExit(); } catch { } }
             SqlConnection.ClearAllPools();
             foreach (var arq in copiados.Concat(new[] { "UltAtFdig.cfg", "Atz.txt", "AppFarmaDig.zip" }.Select(a => Path.Combine(Pasta, a))))

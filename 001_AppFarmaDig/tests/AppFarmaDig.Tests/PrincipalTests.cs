@@ -1,0 +1,137 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using AppFarmaDig.BLL;
+using AppFarmaDig.DTO;
+using Xunit;
+
+namespace AppFarmaDig.Tests
+{
+    public class PrincipalTests
+    {
+        /// <summary>Starts the program's window as Program.Main does, with the settings saved, and waits for its start-up.</summary>
+        private static frmPrincipal Abre(Ambiente amb, string senha = "farma123")
+        {
+            amb.EscreveConfigIni(Ambiente.Sql);
+            amb.Banco().ExecutaSql("DELETE AppConfiguracao", '|');
+            amb.GravaConfiguracao(senha);
+            var form = new frmPrincipal();
+            form.Show();
+            for (int i = 0; i < 600 && form.Visible && !form.IsDisposed; i++) { Application.DoEvents(); Thread.Sleep(50); }
+            form.Timer1.Enabled = false;
+            return form;
+        }
+
+        [Fact]
+        public void Inicio_AutenticaComASenhaCertaEComAErradaAvisaEPerguntaSeTentaDeNovo()
+        {
+            Ambiente.Isolado(() =>
+            {
+                using (var amb = new Ambiente())
+                using (var dlg = new Dialogos { Resposta = texto => DialogResult.No })
+                {
+                    var form = Abre(amb);
+                    Assert.Equal("Autenticação Concluída Com Sucesso!", form.LblInfo.Text);
+                    Assert.Equal(new[] { "501", "11222333000181", "FARMACIA EXEMPLO", Ambiente.Api }, new[] { Param.cod_drugstore, Param.loginCliente, Param.nomeCliente, Param.endPoint });
+                    Assert.Equal(32, Param.tokenAcesso.Length);
+                    Assert.Empty(dlg.Mensagens);
+
+                    form = Abre(amb, "errada");
+                    Assert.Equal("Falha na Autenticação.", form.LblInfo.Text);
+                    Assert.Equal(new[] { "Autenticação Falhou. Tentar Novamente?" }, dlg.Mensagens);
+                    Assert.Contains("invalid login", File.ReadAllText(Directory.GetFiles(Path.Combine(Ambiente.Pasta, "LogFDig"), "autenticacao_*").Single()));
+                    Assert.False(form.Timer1.Enabled);
+                }
+            });
+        }
+
+        [Fact]
+        public void VerificaPedidos_GravaCadaPedidoUmaVezEAlertaAteAJanelaFechar()
+        {
+            Ambiente.Isolado(() =>
+            {
+                using (var amb = new Ambiente())
+                using (new Dialogos())
+                {
+                    var form = Abre(amb);
+                    Ambiente.Chama(form, "VerificaPedidos");
+                    Ambiente.Chama(form, "VerificaPedidos");
+                    Assert.Equal("1|1001|Pendente|FDIGITAL|16/12/2026 10:30:00", amb.Banco().RetornaReader("SELECT COUNT(*), NumPed, Situacao, Integracao, Data FROM PedOnLine"));
+                    var pedido = Funcoes.RetObj<PedidosDTO>(amb.Banco().ExecutaSqlRet("SELECT Json FROM PedOnLine"));
+                    Assert.Equal(new[] { "MARIA EXEMPLO", "7891000100103" }, new[] { pedido.cliente.nome, pedido.itens[0].ean_code });
+                    Assert.True(form.lblpedido.Visible && form.TopMost && form.Visible && !form.MnuFechar.Enabled);
+
+                    form.Close();
+                    Assert.False(form.IsDisposed);
+                    Assert.False(form.lblpedido.Visible || form.TopMost || form.Visible || !form.MnuFechar.Enabled);
+                }
+            });
+        }
+
+        [Fact]
+        public void Timer_UmaBolaPorTickPedidosEm5E10ProdutosEm10ETeclaF2()
+        {
+            Ambiente.Isolado(() =>
+            {
+                using (var amb = new Ambiente())
+                using (new Dialogos())
+                {
+                    var form = Abre(amb);
+                    var bd = amb.Banco();
+                    Func<string> estado = () => bd.ExecutaSqlRet("SELECT COUNT(*) FROM PedOnLine") + "|" + bd.ExecutaSqlRet("SELECT COUNT(*) FROM Produto WHERE LEN(CodFDig) > 0");
+                    var bolas = new[] { form.Bola1, form.Bola2, form.Bola3, form.Bola4, form.Bola5, form.Bola6, form.Bola7, form.Bola8, form.Bola9, form.Bola10 };
+                    for (int tick = 1; tick <= 4; tick++) Ambiente.Chama(form, "Timer1_Tick", form, EventArgs.Empty);
+                    Assert.Equal("0|0", estado());
+                    Assert.Equal(4, bolas.Count(b => b.Enabled));
+                    Ambiente.Chama(form, "Timer1_Tick", form, EventArgs.Empty);
+                    Assert.Equal("1|0", estado());
+                    bd.ExecutaSql("DELETE PedOnLine", '|');
+                    for (int tick = 6; tick <= 9; tick++) Ambiente.Chama(form, "Timer1_Tick", form, EventArgs.Empty);
+                    Assert.Equal("0|0", estado());
+                    Assert.Equal(9, bolas.Count(b => b.Enabled));
+                    Ambiente.Chama(form, "Timer1_Tick", form, EventArgs.Empty);
+                    Assert.Equal("1|3", estado());
+                    Assert.Equal(0, bolas.Count(b => b.Enabled));
+
+                    bd.ExecutaSql("UPDATE Produto SET CodFDig = ''", '|');
+                    Ambiente.Chama(form, "frmPrincipal_KeyDown", form, new KeyEventArgs(Keys.F2));
+                    Assert.Equal("1|3", estado());
+                    Assert.True(form.Timer1.Enabled);
+                }
+            });
+        }
+
+        [Fact]
+        public void Menu_FecharEAtualizarSoComASenhaDoDiaEAtualizarApagaAConfiguracao()
+        {
+            Ambiente.Isolado(() =>
+            {
+                using (var amb = new Ambiente())
+                using (var dlg = new Dialogos { Senha = "errada", Resposta = texto => DialogResult.Yes })
+                {
+                    amb.GravaConfiguracao("farma123");
+                    var form = new frmPrincipal();
+                    Ambiente.Chama(form, "MnuFechar_Click", form, EventArgs.Empty);
+                    Ambiente.Chama(form, "MnuAtualizar_Click", form, EventArgs.Empty);
+                    Assert.Equal(new[] { "Senha Inválida !", "Confirma a Atualização das Configurações?", "Senha Inválida!" }, dlg.Mensagens);
+                    Assert.Equal("1", amb.Banco().ExecutaSqlRet("SELECT COUNT(*) FROM AppConfiguracao"));
+                    Assert.True(form.Timer1.Enabled);
+
+                    dlg.Senha = DateTime.Now.ToString("ddMMyyyy");
+                    Ambiente.Chama(form, "MnuAtualizar_Click", form, EventArgs.Empty);
+                    Application.DoEvents();
+                    Assert.Equal("O Aplicativo Deverá Ser Reiniciado", dlg.Mensagens.Last());
+                    Assert.Equal("0", amb.Banco().ExecutaSqlRet("SELECT COUNT(*) FROM AppConfiguracao"));
+
+                    form = new frmPrincipal();
+                    form.Timer1.Enabled = true;
+                    Ambiente.Chama(form, "MnuFechar_Click", form, EventArgs.Empty);
+                    Assert.Equal(5, dlg.Mensagens.Count);
+                    Assert.False(form.Timer1.Enabled);
+                }
+            });
+        }
+    }
+}
