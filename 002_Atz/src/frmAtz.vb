@@ -95,7 +95,7 @@ Public Class frmAtz
                     Call Pause(1)
 
                     ' Executa RenteriaSist
-                    Call Shell(MyPath & "\RENTERIASist.exe", AppWinStyle.MinimizedFocus)
+                    Call Shell(Path.Combine(MyPath, "RENTERIASist.exe"), AppWinStyle.MinimizedFocus)
                 Case "Abcfarma"
 
                     LblMens.Text = "<div align='center'><b><font size='+6'>Recebendo Dados<font color='#B02B2C'> Por Favor Aguarde...</font></font></b></div>"
@@ -238,7 +238,7 @@ Public Class frmAtz
                     End If
 
                     ' Executa o aplicativo atualizado
-                    Call Shell((MyPath & "\" & Programa & ".exe") & IIf(Programa.ToLower = "mcfpop", " 1", ""), AppWinStyle.MinimizedFocus)
+                    Call Shell(Path.Combine(MyPath, Programa & ".exe") & IIf(Programa.ToLower = "mcfpop", " 1", ""), AppWinStyle.MinimizedFocus)
             End Select
 
 

@@ -814,7 +814,7 @@ namespace AppFarmaDig
                             Pause(1);
                         }
 
-                        System.Diagnostics.Process.Start(myPath + "\\" + "Atz.exe");
+                        System.Diagnostics.Process.Start(Path.Combine(myPath, "Atz.exe"));
                         Close();
                         base.Dispose();
                         Application.Exit();

@@ -117,6 +117,27 @@ namespace AppFarmaDig.Tests
             servidores.Add(Process.Start(psi));
         }
 
+        /// <summary>Waits for a process started from programa in pasta (its command line names both) and kills it.</summary>
+        public static bool EncerraProcesso(string pasta, string programa)
+        {
+            for (int i = 0; i < 300; i++)
+            {
+                foreach (var dir in Directory.GetDirectories("/proc"))
+                {
+                    string linha;
+                    try { linha = File.ReadAllText(Path.Combine(dir, "cmdline")).Replace('\0', ' ').Replace('\\', '/'); }
+                    catch (Exception) { continue; }
+                    if (linha.Contains(pasta + "/" + programa) && int.TryParse(Path.GetFileName(dir), out int pid))
+                    {
+                        Process.GetProcessById(pid).Kill();
+                        return true;
+                    }
+                }
+                Thread.Sleep(100);
+            }
+            return false;
+        }
+
         private static bool PortaAberta(int porta)
         {
             try { using (new TcpClient("127.0.0.1", porta)) return true; }
