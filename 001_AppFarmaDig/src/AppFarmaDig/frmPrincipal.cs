@@ -137,7 +137,7 @@ namespace AppFarmaDig
                         OperacoesProds.EnvProdutoAlt(prod);
                     }
 
-                    using (var arq = new StreamWriter(Application.StartupPath + "\\" + "ultAtFdig.cfg"))
+                    using (var arq = new StreamWriter(Application.StartupPath + "\\" + "UltAtFdig.cfg"))
                     {
                         Param.dtUltAtualiz = dt.ToString("dd/MM/yyyy HH:mm:ss");
                         arq.WriteLine(dt.ToString("dd/MM/yyyy HH:mm:ss"));

@@ -162,7 +162,7 @@ namespace AppFarmaDig.Tests
             foreach (var form in Application.OpenForms.Cast<Form>().ToList()) form.Dispose();
             foreach (var p in servidores) { try { p.Kill(); p.WaitForExit(); } catch { } }
             SqlConnection.ClearAllPools();
-            foreach (var arq in copiados.Concat(new[] { "UltAtFdig.cfg", "ultAtFdig.cfg", "Atz.txt", "AppFarmaDig.zip" }.Select(a => Path.Combine(Pasta, a))))
+            foreach (var arq in copiados.Concat(new[] { "UltAtFdig.cfg", "Atz.txt", "AppFarmaDig.zip" }.Select(a => Path.Combine(Pasta, a))))
                 if (File.Exists(arq)) File.Delete(arq);
             if (Directory.Exists(Path.Combine(Pasta, "LogFDig"))) Directory.Delete(Path.Combine(Pasta, "LogFDig"), true);
             Directory.SetCurrentDirectory(cwd);

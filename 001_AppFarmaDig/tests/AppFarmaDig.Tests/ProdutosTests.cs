@@ -82,6 +82,8 @@ namespace AppFarmaDig.Tests
                     Param.tokenAcesso = auth.access_token;
                     var form = new frmPrincipal();
                     var bd = amb.Banco();
+                    File.WriteAllText(Path.Combine(Ambiente.Pasta, "UltAtFdig.cfg"), "01/12/2026 10:00:00\r\n");
+                    Assert.True((bool)Ambiente.Chama(form, "VerificaArquivos"));
 
                     Ambiente.Chama(form, "Processamento");
                     var enviados = JObject.Parse(File.ReadAllText(amb.Produtos))["products"];
@@ -96,8 +98,9 @@ namespace AppFarmaDig.Tests
                     Assert.Equal(3, enviados.Count());
                     var alterado = enviados.Children<JProperty>().Single(p => (int)p.Value["cod_product"] == 3).Value;
                     Assert.Equal(new object[] { 13.5m, 7 }, new object[] { (decimal)alterado["price"], (int)alterado["stock"] });
-                    Assert.Equal("05/12/2026 14:30:00", File.ReadAllLines(Path.Combine(Ambiente.Pasta, "UltAtFdig.cfg"))[0]);
                     Assert.Equal("Aguardando o Processamento...", form.LblInfo.Text);
+                    Assert.True((bool)Ambiente.Chama(form, "VerificaArquivos"));
+                    Assert.Equal("05/12/2026 14:30:00", Param.dtUltAtualiz);
                 }
             });
         }
