@@ -39,6 +39,7 @@ namespace AppFarmaDig
         {
             if (disposing && (this.components != null))
             {
+                this.NotifyIcon1.Dispose();
                 this.components.Dispose();
 
             }

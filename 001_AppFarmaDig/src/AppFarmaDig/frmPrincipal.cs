@@ -391,6 +391,7 @@ namespace AppFarmaDig
                             Timer1.Interval = intervalo * 1000 * 60 / 10;
 
                             VerificaAtualizacoes();
+                            if (IsDisposed) return;
 
                             LblInfo.Text = "Aguardando Autenticação...";
                             var login = "{\"login\":\"" + Param.loginCliente + "\",\"pass\":\"" + Param.senhaCliente +
