@@ -30,7 +30,7 @@ Public Class frmAtz
         Try
             Dim CarregaAtz As New StreamReader(MyPath & "\Atz.txt")
 
-            DadosAtz = CarregaAtz.ReadLine
+            DadosAtz = If(CarregaAtz.ReadLine, "")
 
             CarregaAtz.Dispose()
             CarregaAtz.Close()
@@ -244,6 +244,11 @@ Public Class frmAtz
 
         Catch EX As Exception
             Me.Cursor = Cursors.Default
+            ' Volta o executavel renomeado se o novo nao chegou
+            If Programa = "Terminal" Then Programa = "RenteriaSist"
+            If Not System.IO.File.Exists(MyPath & "\" & Programa & ".exe") And System.IO.File.Exists(MyPath & "\" & Programa & ".old") Then
+                Call System.IO.File.Move(MyPath & "\" & Programa & ".old", MyPath & "\" & Programa & ".exe")
+            End If
             Call MsgBox(EX.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Sistemas Exemplo ATZ")
         End Try
 
@@ -272,7 +277,7 @@ Public Class frmAtz
     Function PosVt(ByVal strVet As String, ByVal Pos As Integer, Optional ByVal Sep As String = "|") As String
 
         Dim strVetTotal() As String = strVet.Split(CChar(Sep))
-        If Pos > UBound(strVetTotal) Then Return 0
+        If Pos > UBound(strVetTotal) Then Return ""
         Return strVetTotal(Pos).ToString()
 
     End Function

@@ -5,8 +5,8 @@ Usage: server.py PORT DATADIR [DB=SCRIPT.sql ...]
 One SQLite file per database (the login's Initial Catalog) lives in DATADIR; a script given as
 DB=FILE runs when that database's file is first made. Any login is accepted. Batches are split on
 ';' and rewritten from the T-SQL forms the project uses (SELECT TOP n, DELETE without FROM, LEN(),
-dd/MM/yyyy [HH:mm[:ss]] date literals) to SQLite. Result columns carry the value's type: INT,
-DECIMAL, DATETIME, NVARCHAR(MAX) and NULL. Failures go back as TDS errors.
+dd/MM/yyyy [HH:mm[:ss]] and yyyy-MM-ddTHH:mm:ss date literals) to SQLite. Result columns carry the
+value's type: INT, DECIMAL, DATETIME, NVARCHAR(MAX) and NULL. Failures go back as TDS errors.
 """
 import datetime, decimal, os, re, socketserver, sqlite3, struct, sys, threading
 
@@ -30,6 +30,7 @@ sqlite3.register_converter("DATETIME", parse_datetime)
 
 LITERAL = re.compile(r"('(?:[^']|'')*')")
 DATE = re.compile(r"^'(\d{1,2})/(\d{1,2})/(\d{4})(?: (\d{1,2}):(\d{2})(?::(\d{2}))?)?'$")
+ISO_DATE = re.compile(r"^'(\d{4}-\d{2}-\d{2})T(\d{2}:\d{2}:\d{2})'$")
 TOP = re.compile(r"\bSELECT\s+TOP\s+(\d+)\s+", re.I)
 
 
@@ -58,6 +59,7 @@ def rewrite(stmt):
             if m:
                 d, mo, y, h, mi, s = m.groups()
                 piece = "'%s-%02d-%02d %02d:%s:%s'" % (y, int(mo), int(d), int(h or 0), mi or "00", s or "00")
+            piece = ISO_DATE.sub(r"'\1 \2'", piece)
         else:
             top = TOP.search(piece)
             if top:

@@ -85,6 +85,7 @@ namespace AppFarmaDig
                                         Funcoes.CriaLog("inclusao", mensagem);
                                         LblInfo.Text = mensagem;
                                         Pause(1);
+                                        break;
                                     }
                                     else
                                     {
@@ -100,6 +101,7 @@ namespace AppFarmaDig
                                     Funcoes.CriaLog("inclusao", mensagem);
                                     LblInfo.Text = mensagem;
                                     Pause(1);
+                                    break;
                                 }
                                 else
                                 {
@@ -107,6 +109,7 @@ namespace AppFarmaDig
                                     Funcoes.CriaLog("inclusao", mensagem);
                                     LblInfo.Text = mensagem;
                                     Pause(1);
+                                    break;
                                 }
                             }
                             else
@@ -394,8 +397,7 @@ namespace AppFarmaDig
                             if (IsDisposed) return;
 
                             LblInfo.Text = "Aguardando Autenticação...";
-                            var login = "{\"login\":\"" + Param.loginCliente + "\",\"pass\":\"" + Param.senhaCliente +
-                                        "\"}";
+                            var login = new JsonSerialize().ConverteObjectParaJSon(new { login = Param.loginCliente, pass = Param.senhaCliente });
 
                             while (true)
                             {
@@ -698,7 +700,7 @@ namespace AppFarmaDig
                 if (config.jsConfig != "")
                 {
                     sql = "INSERT INTO AppConfiguracao (Aplicativo, Configuracao, DataCadastro) " +
-                          "VALUES('AppFarmaDig','" + (config.jsConfig ?? "").Replace("'", "''") + "','" + DateTime.Now.ToString() + "')";
+                          "VALUES('AppFarmaDig','" + (config.jsConfig ?? "").Replace("'", "''") + "','" + DateTime.Now.ToString("s") + "')";
                     BD.ExecutaSql(sql, '|');
                 }
 

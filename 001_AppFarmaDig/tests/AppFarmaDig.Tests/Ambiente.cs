@@ -64,7 +64,7 @@ namespace AppFarmaDig.Tests
         /// Runs a test body on a thread of its own, as the program runs on its UI thread: its
         /// message queue, timers and the quit message of Application.Exit stay with it. Replies of
         /// the Http* methods arrive on the thread pool: Mono's WinForms context would send them to
-        /// the thread that made the first form.
+        /// the thread that made the first form. A body still running after five minutes fails.
         /// </summary>
         public static void Isolado(Action corpo)
         {
@@ -72,8 +72,9 @@ namespace AppFarmaDig.Tests
             Exception erro = null;
             var t = new Thread(() => { try { corpo(); } catch (Exception ex) { erro = ex; } });
             t.SetApartmentState(ApartmentState.STA);
+            t.IsBackground = true;
             t.Start();
-            t.Join();
+            Assert.True(t.Join(TimeSpan.FromMinutes(5)), "the test body did not end");
             if (erro != null) System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(erro).Throw();
         }
 

@@ -20,7 +20,7 @@ namespace AppFarmaDig.Tests
                     string pasta = Path.Combine(amb.Temp, "programa");
                     Directory.CreateDirectory(pasta);
                     var bin = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
-                    foreach (var arq in bin.GetFiles("System.*.dll").Concat(bin.GetFiles("D*.dll")).Concat(bin.GetFiles("N*.dll")).Concat(bin.GetFiles("A*.exe")))
+                    foreach (var arq in bin.GetFiles("System.*.dll").Concat(bin.GetFiles("D*.dll")).Concat(bin.GetFiles("N*.dll")).Concat(bin.GetFiles("A*.exe*")))
                         arq.CopyTo(Path.Combine(pasta, arq.Name));
                     byte[] antiga = File.ReadAllBytes(Path.Combine(pasta, "AppFarmaDig.exe"));
                     // The new version is any program that stays open: a copy of Atz, which waits on its message.

@@ -1,6 +1,8 @@
+using System.Data;
 using System.IO;
 using System.Linq;
 using AppFarmaDig.BLL;
+using Newtonsoft.Json.Linq;
 using Xunit;
 
 namespace AppFarmaDig.Tests
@@ -21,6 +23,13 @@ namespace AppFarmaDig.Tests
                 new[] { Funcoes.UltDiaMes(2, 2024), Funcoes.UltDiaMes(12, 2026), "FARMACIA DIGITAL".MaiuscMinusc(), "16/12/2026".SqlData() });
             Assert.True(Funcoes.Isdate("28/02/2026") && !Funcoes.Isdate("31/02/2026"));
             Assert.Equal("\u00C2\u00C4", Funcoes.Encripta("AB"));
+
+            var tabela = new DataTable();
+            tabela.Columns.Add("Nome");
+            tabela.Columns.Add("Pasta");
+            tabela.Rows.Add("FARMÁCIA \"CENTRAL\"", "C:\\MelnoTix");
+            var linha = JArray.Parse(Funcoes.DataTable_JSON_StringBuilder(tabela))[0];
+            Assert.Equal(new[] { "FARMÁCIA \"CENTRAL\"", "C:\\MelnoTix" }, new[] { (string)linha["Nome"], (string)linha["Pasta"] });
         }
 
         [Fact]

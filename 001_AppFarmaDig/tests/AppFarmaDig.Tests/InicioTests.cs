@@ -23,6 +23,10 @@ namespace AppFarmaDig.Tests
 
             Assert.Contains("AppFarmadig.exe", File.ReadAllText(desktop));
             Assert.Equal(File.ReadAllText(desktop), File.ReadAllText(startup));
+
+            File.Delete(desktop);
+            Funcoes.CriaAtalho();
+            Assert.Equal(File.ReadAllText(desktop), File.ReadAllText(startup));
         }
 
         [Fact]

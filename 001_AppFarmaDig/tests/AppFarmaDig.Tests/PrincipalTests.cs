@@ -1,5 +1,8 @@
 using System;
+using System.Globalization;
 using System.IO;
+using System.Net;
+using System.Text;
 using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
@@ -43,6 +46,25 @@ namespace AppFarmaDig.Tests
                     Assert.Equal(new[] { "Autenticação Falhou. Tentar Novamente?" }, dlg.Mensagens);
                     Assert.Contains("invalid login", File.ReadAllText(Directory.GetFiles(Path.Combine(Ambiente.Pasta, "LogFDig"), "autenticacao_*").Single()));
                     Assert.False(form.Timer1.Enabled);
+
+                    // A server that answers only after the wait of about 60 s, then no server at all.
+                    var lento = new HttpListener();
+                    lento.Prefixes.Add("http://127.0.0.1:18087/");
+                    lento.Start();
+                    new Thread(() =>
+                    {
+                        var ctx = lento.GetContext();
+                        Thread.Sleep(65000);
+                        var corpo = Encoding.UTF8.GetBytes("{\"error\":\"late reply\"}");
+                        ctx.Response.OutputStream.Write(corpo, 0, corpo.Length);
+                        ctx.Response.Close();
+                    }) { IsBackground = true }.Start();
+                    var login = "{\"login\":\"11222333000181\",\"pass\":\"farma123\"}";
+                    Param.endPoint = "http://127.0.0.1:18087";
+                    Assert.Equal("", OperacoesProds.ProcessaProd(1, login));
+                    Param.endPoint = "http://127.0.0.1:18088";
+                    Assert.Equal("", OperacoesProds.ProcessaProd(1, login));
+                    lento.Close();
                 }
             });
         }
@@ -56,7 +78,10 @@ namespace AppFarmaDig.Tests
                 using (new Dialogos())
                 {
                     var form = Abre(amb);
+                    // A machine whose dates read dd.MM.yyyy: the order's date still goes in right.
+                    Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
                     Ambiente.Chama(form, "VerificaPedidos");
+                    Thread.CurrentThread.CurrentCulture = new CultureInfo("pt-BR");
                     Ambiente.Chama(form, "VerificaPedidos");
                     Assert.Equal("1|1001|Pendente|FDIGITAL|16/12/2026 10:30:00", amb.Banco().RetornaReader("SELECT COUNT(*), NumPed, Situacao, Integracao, Data FROM PedOnLine"));
                     var pedido = Funcoes.RetObj<PedidosDTO>(amb.Banco().ExecutaSqlRet("SELECT Json FROM PedOnLine"));

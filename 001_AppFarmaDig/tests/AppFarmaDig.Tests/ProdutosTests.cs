@@ -67,6 +67,9 @@ namespace AppFarmaDig.Tests
                 lista = OperacoesProds.RetProdutoAlt(out dt);
                 Assert.Equal(new[] { "101", "102", "105" }, lista.Select(p => p.id).OrderBy(i => i));
                 Assert.Equal(new object[] { 8.8m, 8.8m }, new object[] { lista.First(p => p.id == "101").price, lista.First(p => p.id == "101").priceOffer });
+                Assert.Equal(new DateTime(2026, 12, 3, 8, 0, 0), dt);
+                Param.dtUltAtualiz = dt.ToString("dd/MM/yyyy HH:mm:ss");
+                Assert.Empty(OperacoesProds.RetProdutoAlt(out dt));
             }
         }
 
@@ -101,6 +104,12 @@ namespace AppFarmaDig.Tests
                     Assert.Equal("Aguardando o Processamento...", form.LblInfo.Text);
                     Assert.True((bool)Ambiente.Chama(form, "VerificaArquivos"));
                     Assert.Equal("05/12/2026 14:30:00", Param.dtUltAtualiz);
+
+                    // A refused batch is logged once, not sent again and again.
+                    Param.tokenAcesso = "vencido";
+                    bd.ExecutaSql("UPDATE Produto SET CodFDig = '' WHERE Cod_prod = 1", '|');
+                    Ambiente.Chama(form, "Processamento");
+                    Assert.Single(File.ReadAllLines(Path.Combine(Ambiente.Pasta, "LogFDig", "inclusao_.log")), l => l.Contains("invalid token"));
                 }
             });
         }

@@ -54,12 +54,19 @@ Public Class AtzTests
         Using p As New Pasta()
             Dim servidor = p.Arquivo("servidor")
             Directory.CreateDirectory(servidor)
-            File.WriteAllBytes(Path.Combine(servidor, "RENTERIASist.exe"), p.Atz)
             File.WriteAllText(Path.Combine(servidor, "Libs.txt"), "lib1.dll|lib2.dll" & vbCrLf)
             File.WriteAllText(Path.Combine(servidor, "lib1.dll"), "um")
             File.WriteAllText(Path.Combine(servidor, "lib2.dll"), "dois")
             File.WriteAllText(p.Arquivo("RenteriaSist.exe"), "velho")
             File.WriteAllText(p.Arquivo("lib1.dll"), "antiga")
+
+            ' No RENTERIASist.exe on the server: the message shows and the old program is put back.
+            Dim atz = p.Roda("Terminal!" & servidor)
+            Assert.False(atz.WaitForExit(10000), "Atz should wait on its message")
+            atz.Kill()
+            Assert.Equal("velho", File.ReadAllText(p.Arquivo("RenteriaSist.exe")))
+
+            File.WriteAllBytes(Path.Combine(servidor, "RENTERIASist.exe"), p.Atz)
             Termina(p.Roda("Terminal!" & servidor))
             Assert.Equal("velho", File.ReadAllText(p.Arquivo("RenteriaSist.old")))
             Assert.Equal("um|dois", File.ReadAllText(p.Arquivo("lib1.dll")) & "|" & File.ReadAllText(p.Arquivo("lib2.dll")))

@@ -11,6 +11,7 @@ using System.Linq;
 using System.IO;
 using IWshRuntimeLibrary;
 using System.Runtime.InteropServices;
+using System.Configuration;
 
 namespace AppFarmaDig.BLL
 {
@@ -230,7 +231,7 @@ namespace AppFarmaDig.BLL
 
         public static string RecuperaIpRemoto(string Cnpj) //Recupera o Ip Publico do Cliente
         {
-            OperacoesBD AcessODBC = new OperacoesBD("www.rallalin.example", "Rallalin", "RENTERIA", "SENHA_WEB");
+            OperacoesBD AcessODBC = new OperacoesBD("www.rallalin.example", "Rallalin", ConfigurationManager.AppSettings["UsuarioWeb"], ConfigurationManager.AppSettings["SenhaWeb"]);
 
             string vRetornoHost = "";
             if (VerificaHost("www.rallalin.example"))
@@ -256,6 +257,7 @@ namespace AppFarmaDig.BLL
                     vRet = (reply.Status == IPStatus.Success);
                 }
                 catch { }
+                host.Dispose();
                 if (vRet) break; //Sai do Loop Assim que Pingar
                 Pause(1); //Aguarda 1s para fazer novo Pin
             }
@@ -308,7 +310,7 @@ namespace AppFarmaDig.BLL
                 string _jsonPedido = RetJson(pd);
                 DateTime dtEmissaoPedido = DateTime.Parse(pd.emissao);
 
-                vSql = "INSERT INTO PedOnLine (NumPed, Numvenda, Json, Data, Situacao, Atendente, Integracao) VALUES (" + numPed.ToString() + ",0,'" + _jsonPedido.Replace("'", "''") + "','" + dtEmissaoPedido + "','Pendente',0,'FDIGITAL')";
+                vSql = "INSERT INTO PedOnLine (NumPed, Numvenda, Json, Data, Situacao, Atendente, Integracao) VALUES (" + numPed.ToString() + ",0,'" + _jsonPedido.Replace("'", "''") + "','" + dtEmissaoPedido.ToString("s") + "','Pendente',0,'FDIGITAL')";
                 int resSql = AcessODBC.ExecutaSql(vSql, '|');
                 if (resSql == 0)
                     throw new Exception("Erro ao Gravar Pedido: " + numPed.ToString());
@@ -491,11 +493,11 @@ namespace AppFarmaDig.BLL
                     {
                         if (j < tabela.Columns.Count - 1)
                         {
-                            JSONString.Append("\"" + tabela.Columns[j].ColumnName.ToString() + "\":" + "\"" + tabela.Rows[i][j].ToString() + "\",");
+                            JSONString.Append("\"" + tabela.Columns[j].ColumnName.ToString() + "\":" + Newtonsoft.Json.JsonConvert.ToString(tabela.Rows[i][j].ToString()) + ",");
                         }
                         else if (j == tabela.Columns.Count - 1)
                         {
-                            JSONString.Append("\"" + tabela.Columns[j].ColumnName.ToString() + "\":" + "\"" + tabela.Rows[i][j].ToString() + "\"");
+                            JSONString.Append("\"" + tabela.Columns[j].ColumnName.ToString() + "\":" + Newtonsoft.Json.JsonConvert.ToString(tabela.Rows[i][j].ToString()));
                         }
                     }
                     if (i == tabela.Rows.Count - 1)
@@ -537,7 +539,7 @@ namespace AppFarmaDig.BLL
                 string iPDmaster = RetornaIpDmaster();
                 if (iPDmaster != "")
                 {
-                    OperacoesBD AcessODBC = new OperacoesBD(iPDmaster, "Rallalin", "RENTERIA", "SENHA_REMOTA");
+                    OperacoesBD AcessODBC = new OperacoesBD(iPDmaster, "Rallalin", ConfigurationManager.AppSettings["UsuarioRemoto"], ConfigurationManager.AppSettings["SenhaRemota"]);
 
                     string vSql = "SELECT VersaoFarmaDig FROM Parametros";
                     Versao = AcessODBC.ExecutaSqlRet(vSql);
@@ -567,14 +569,14 @@ namespace AppFarmaDig.BLL
             OperacoesBD AcessODBC = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
             string vSql = "SELECT HostMicro FROM Parametros";
             string Host = AcessODBC.ExecutaSqlRet(vSql);
-            AcessODBC = new OperacoesBD(Host, "Rallalin", "RENTERIA", "SENHA_REMOTA");
+            AcessODBC = new OperacoesBD(Host, "Rallalin", ConfigurationManager.AppSettings["UsuarioRemoto"], ConfigurationManager.AppSettings["SenhaRemota"]);
 
             bool Tabela = AcessODBC.VerificaBdRemoto(Host); //Passa o IP do Site para Verificar BD
 
             //Se não Encontrar BD Local Procurar Pelo Ip Publico
             if (!Tabela)
             {
-                Host = RecuperaIpRemoto("191"); //Recupera o Ip Publico do Cliente
+                Host = RecuperaIpRemoto(new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL").ExecutaSqlRet("SELECT Cnpj FROM Empresa")); //Recupera o Ip Publico do Cliente pelo Cnpj da Empresa
                 if (Host.IndexOf(',') < 0) Host = Host + ",1666";
 
                 Tabela = AcessODBC.VerificaBdRemoto(Host);
@@ -628,7 +630,7 @@ namespace AppFarmaDig.BLL
                 sc.TargetPath = @"C:\AppFarmaDig\AppFarmadig.exe";
                 sc.Save();
 
-                System.IO.File.Copy(desktop, start); //Duplica para a Pasta Startup
+                System.IO.File.Copy(desktop, start, true); //Duplica para a Pasta Startup
             }
         }
     }

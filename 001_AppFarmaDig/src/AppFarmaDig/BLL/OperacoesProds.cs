@@ -1,6 +1,7 @@
 using AppFarmaDig.DTO;
 using System;
 using System.Collections.Generic;
+using System.Configuration;
 using System.Data;
 using System.Linq;
 using System.Net.Http;
@@ -19,6 +20,12 @@ namespace AppFarmaDig.BLL
         /// </summary>
         static string respJson = "";
 
+        /// <summary>
+        /// Counts the calls of ProcessaProd. A reply is kept only while the call that asked for it
+        /// is still the current one, so a reply that comes after its wait ended is dropped.
+        /// </summary>
+        static int pedidoAtual = 0;
+
         #region Processa Produtos
         /// <summary>
         /// Starts the request chosen by tipo: 1 auth, 2 batch insert, 3 update, 4 open orders, 5
@@ -30,6 +37,7 @@ namespace AppFarmaDig.BLL
             // Clear the field first, or a reply left over from an earlier call would end the wait
             // at once.
             respJson = "";
+            pedidoAtual++;
             switch (tipo)
             {
                 case 1:
@@ -210,8 +218,8 @@ namespace AppFarmaDig.BLL
         #region Retorna Produtos Alterados pela Drugstore
         /// <summary>
         /// Returns products that already have a marketplace id and changed after
-        /// Param.dtUltAtualiz. dtInicio ends as the Ultima_mov of the last row read, or stays the
-        /// start date when there are no rows.
+        /// Param.dtUltAtualiz. dtInicio ends as the latest Ultima_mov read (with class discounts
+        /// on, or the class's Ultima_alt when later), or stays the start date when there are no rows.
         /// </summary>
         public static List<ProdutoPutDTO> RetProdutoAlt(out DateTime dtInicio)
         {
@@ -226,19 +234,19 @@ namespace AppFarmaDig.BLL
             if (!Param.descontoClasse)
             {
                 selJoin = " FROM Produto JOIN Classes ON Classes.Nome = Produto.Classe";
-                // The date is written as dd/MM/yyyy text, so the comparison depends on the server
-                // reading that format.
-                selWhere = " WHERE Ultima_mov > '" + dtInicio.ToString("dd/MM/yyyy HH:mm:ss") + "' AND LEN(CodFDig) > 0 ORDER BY Ultima_mov";
+                // The date is written as ISO 8601 text (yyyy-MM-ddTHH:mm:ss), which the server reads
+                // the same whatever its date format.
+                selWhere = " WHERE Ultima_mov > '" + dtInicio.ToString("s") + "' AND LEN(CodFDig) > 0 ORDER BY Ultima_mov";
             }
             else
             {
                 selJoin = " FROM Produto JOIN Classes ON Classes.Nome = Produto.Classe";
                 // With class discounts on, a change to the class also counts, because it alters
                 // the derived offer price.
-                selWhere = " WHERE(Produto.Ultima_mov > '" + dtInicio.ToString("dd/MM/yyyy HH:mm:ss") + "' OR Classes.Ultima_alt > '" + dtInicio.ToString("dd/MM/yyyy HH:mm:ss") + "') AND LEN(CodFDig) > 0";
+                selWhere = " WHERE(Produto.Ultima_mov > '" + dtInicio.ToString("s") + "' OR Classes.Ultima_alt > '" + dtInicio.ToString("s") + "') AND LEN(CodFDig) > 0";
             }
 
-            string sql = "SELECT Cod_prod, Codbarras, Descricao, Unidade, Fabricante, Classe, RTRIM([Desc]) Descto, RTRIM(DescMax) DescMax, RTRIM(Estoque) Estoque, Pvenda, Desconto, Fracionado, CodFDig, Ultima_mov, RTRIM(UsoCont) UsoCont" + selJoin + selWhere;
+            string sql = "SELECT Cod_prod, Codbarras, Descricao, Unidade, Fabricante, Classe, RTRIM([Desc]) Descto, RTRIM(DescMax) DescMax, RTRIM(Estoque) Estoque, Pvenda, Desconto, Fracionado, CodFDig, Ultima_mov, Classes.Ultima_alt, RTRIM(UsoCont) UsoCont" + selJoin + selWhere;
 
             DTResult = Banco.RetornaTable(sql);
             int linhas = DTResult.Rows.Count;
@@ -249,7 +257,10 @@ namespace AppFarmaDig.BLL
                     try
                     {
                         produto = new ProdutoPutDTO();
-                        dtInicio = DTResult.Rows[i].Field<DateTime>("Ultima_mov");
+                        // The rows come in no set order: the stamp moves to the latest change read,
+                        // and with class discounts on a change of the class counts too.
+                        if (DTResult.Rows[i].Field<DateTime?>("Ultima_mov") > dtInicio) dtInicio = DTResult.Rows[i].Field<DateTime>("Ultima_mov");
+                        if (Param.descontoClasse && DTResult.Rows[i].Field<DateTime?>("Ultima_alt") > dtInicio) dtInicio = DTResult.Rows[i].Field<DateTime>("Ultima_alt");
                         int stock = int.Parse(DTResult.Rows[i].Field<string>("Estoque"));
                         decimal price = DTResult.Rows[i].Field<decimal>("Pvenda");
                         decimal priceOffer = DTResult.Rows[i].Field<decimal>("Desconto");
@@ -336,13 +347,22 @@ namespace AppFarmaDig.BLL
         #region HttpAutenticar
         static async void HttpAutenticar(string jSon)
         {
-            using (HttpClient client = new HttpClient())
+            int pedido = pedidoAtual;
+            try
             {
-                string url = Param.endPoint + "/drugstore/auth";
-                var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
-                content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
-                var response = await client.PostAsync(url, content);
-                respJson = await response.Content.ReadAsStringAsync();
+                using (HttpClient client = new HttpClient())
+                {
+                    string url = Param.endPoint + "/drugstore/auth";
+                    var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
+                    content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
+                    var response = await client.PostAsync(url, content);
+                    string resposta = await response.Content.ReadAsStringAsync();
+                    if (pedido == pedidoAtual) respJson = resposta;
+                }
+            }
+            catch (Exception)
+            {
+                // No reply: ProcessaProd returns "" when its wait ends.
             }
         }
         #endregion
@@ -350,14 +370,23 @@ namespace AppFarmaDig.BLL
         #region HttpIncluir
         static async void HttpIncluir(string jSon)
         {
-            using (HttpClient client = new HttpClient())
+            int pedido = pedidoAtual;
+            try
             {
-                string url = Param.endPoint + "/product/batch";
-                client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
-                var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
-                content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
-                var response = await client.PostAsync(url, content);
-                respJson = await response.Content.ReadAsStringAsync();
+                using (HttpClient client = new HttpClient())
+                {
+                    string url = Param.endPoint + "/product/batch";
+                    client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
+                    var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
+                    content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
+                    var response = await client.PostAsync(url, content);
+                    string resposta = await response.Content.ReadAsStringAsync();
+                    if (pedido == pedidoAtual) respJson = resposta;
+                }
+            }
+            catch (Exception)
+            {
+                // No reply: ProcessaProd returns "" when its wait ends.
             }
         }
         #endregion
@@ -365,21 +394,30 @@ namespace AppFarmaDig.BLL
         #region HttpAlterar
         static async void HttpAlterar(string jSon)
         {
+            int pedido = pedidoAtual;
             JsonSerialize Json = new JsonSerialize();
             ProdutoPutDTO produto = new ProdutoPutDTO();
 
             produto = Json.ConverteJSonParaObject<ProdutoPutDTO>(jSon);
 
-            using (HttpClient client = new HttpClient())
+            try
             {
-                // The product id in the URL is read back from the same JSON that is sent as the
-                // body.
-                string url = Param.endPoint + "/product/" + produto.id; ;
-                client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
-                var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
-                content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
-                var response = await client.PutAsync(url, content);
-                respJson = await response.Content.ReadAsStringAsync();
+                using (HttpClient client = new HttpClient())
+                {
+                    // The product id in the URL is read back from the same JSON that is sent as the
+                    // body.
+                    string url = Param.endPoint + "/product/" + produto.id; ;
+                    client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
+                    var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
+                    content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
+                    var response = await client.PutAsync(url, content);
+                    string resposta = await response.Content.ReadAsStringAsync();
+                    if (pedido == pedidoAtual) respJson = resposta;
+                }
+            }
+            catch (Exception)
+            {
+                // No reply: ProcessaProd returns "" when its wait ends.
             }
         }
         #endregion
@@ -387,12 +425,21 @@ namespace AppFarmaDig.BLL
         #region HttpRetPedidos
         static async void HttpRetPedidos()
         {
-            using (HttpClient client = new HttpClient())
+            int pedido = pedidoAtual;
+            try
             {
-                string url = Param.endPoint + "/order/open/" + Param.cod_drugstore;
-                client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
-                var response = await client.GetAsync(url);
-                respJson = await response.Content.ReadAsStringAsync();
+                using (HttpClient client = new HttpClient())
+                {
+                    string url = Param.endPoint + "/order/open/" + Param.cod_drugstore;
+                    client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
+                    var response = await client.GetAsync(url);
+                    string resposta = await response.Content.ReadAsStringAsync();
+                    if (pedido == pedidoAtual) respJson = resposta;
+                }
+            }
+            catch (Exception)
+            {
+                // No reply: ProcessaProd returns "" when its wait ends.
             }
         }
         #endregion
@@ -411,7 +458,7 @@ namespace AppFarmaDig.BLL
             // seconds.
             if (ipDmaster != "")
             {
-                OperacoesBD Banco = new OperacoesBD(ipDmaster + ",1666", "Rallalin", "statususer", "<central-db-password>");
+                OperacoesBD Banco = new OperacoesBD(ipDmaster + ",1666", "Rallalin", ConfigurationManager.AppSettings["UsuarioStatus"], ConfigurationManager.AppSettings["SenhaStatus"]);
 
                 // The stored CNPJ is stripped of '.', '/' and '-' so it can match the login, which
                 // is compared without punctuation.
