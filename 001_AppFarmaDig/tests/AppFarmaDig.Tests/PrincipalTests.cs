@@ -14,6 +14,15 @@ namespace AppFarmaDig.Tests
 {
     public class PrincipalTests
     {
+        /// <summary>Runs what is posted on the thread pool, as Isolado's tests do, and keeps an exception that would reach the UI thread's loop.</summary>
+        private sealed class Contexto : SynchronizationContext
+        {
+            public Exception Escapou;
+
+            public override void Post(SendOrPostCallback d, object state) =>
+                base.Post(s => { try { d(s); } catch (Exception ex) { Escapou = ex; } }, state);
+        }
+
         /// <summary>Starts the program's window as Program.Main does, with the settings saved, and waits for its start-up.</summary>
         private static frmPrincipal Abre(Ambiente amb, string senha = "farma123")
         {
@@ -62,8 +71,12 @@ namespace AppFarmaDig.Tests
                     var login = "{\"login\":\"11222333000181\",\"pass\":\"farma123\"}";
                     Param.endPoint = "http://127.0.0.1:18087";
                     Assert.Equal("", OperacoesProds.ProcessaProd(1, login));
+                    var contexto = new Contexto();
+                    SynchronizationContext.SetSynchronizationContext(contexto);
                     Param.endPoint = "http://127.0.0.1:18088";
                     Assert.Equal("", OperacoesProds.ProcessaProd(1, login));
+                    SynchronizationContext.SetSynchronizationContext(null);
+                    Assert.Null(contexto.Escapou);
                     lento.Close();
                 }
             });
