@@ -15,8 +15,8 @@ namespace AppFarmaDig.BLL
     class OperacoesProds
     {
         /// <summary>
-        /// Holds the reply of the last request. The Http* methods write it and ProcessaProd polls
-        /// it, so only one request can be in flight at a time.
+        /// Holds the reply of the current request. The Http* methods write it and ProcessaProd polls
+        /// it, so only one call waits at a time; a request whose wait ended may still be in flight.
         /// </summary>
         static string respJson = "";
 
