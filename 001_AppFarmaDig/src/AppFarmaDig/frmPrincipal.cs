@@ -473,7 +473,7 @@ namespace AppFarmaDig
             {
                 sql = "SELECT MAX(Codigo) FROM Usuarios";
                 sql = Banco.ExecutaSqlRet(sql);
-                cod_usuario = (int.Parse(sql) + 1).ToString() ?? "";
+                cod_usuario = (int.Parse(sql) + 1).ToString();
 
                 sql = "INSERT INTO Usuarios(" +
                       "Codigo, " +
@@ -520,7 +520,7 @@ namespace AppFarmaDig
             {
                 sql = "SELECT MAX(Codigo) FROM Convenios";
                 sql = Banco.ExecutaSqlRet(sql);
-                Convenio = (int.Parse(sql) + 1).ToString() ?? "";
+                Convenio = (int.Parse(sql) + 1).ToString();
 
                 sql = "INSERT INTO Convenios(" +
                       "Codigo, " +
@@ -579,7 +579,7 @@ namespace AppFarmaDig
                 if (Banco.ExecutaSql(sql, '|') == 0)
                 {
                     MessageBox.Show(this,
-                        "Ocorreu Um Erro ao Cadastrar Convênio Codigo: " + Convenio + "", "ERRO",
+                        "Ocorreu Um Erro ao Cadastrar Convênio Codigo: " + Convenio, "ERRO",
                         MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return false;
                 }
@@ -591,7 +591,7 @@ namespace AppFarmaDig
             {
                 sql = "SELECT MAX(Codigo) FROM Convenios";
                 sql = Banco.ExecutaSqlRet(sql);
-                Convenio = (int.Parse(sql) + 1).ToString() ?? "";
+                Convenio = (int.Parse(sql) + 1).ToString();
 
                 sql = "INSERT INTO Convenios(" +
                       "Codigo, " +
@@ -650,7 +650,7 @@ namespace AppFarmaDig
                 if (Banco.ExecutaSql(sql, '|') == 0)
                 {
                     MessageBox.Show(this,
-                        "Ocorreu Um Erro ao Cadastrar Convênio Codigo: " + Convenio + "", "ERRO",
+                        "Ocorreu Um Erro ao Cadastrar Convênio Codigo: " + Convenio, "ERRO",
                         MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return false;
                 }

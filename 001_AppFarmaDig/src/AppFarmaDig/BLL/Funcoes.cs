@@ -280,16 +280,16 @@ namespace AppFarmaDig.BLL
         public static string UltDiaMes(int Mes, int Ano)
         {
             string Opcao = "";
-            string sMes = Mes + "" ?? "";
+            string sMes = Mes.ToString();
             if (Mes == 12)
             {
                 Opcao = "31/" + sMes.PadLeft(2, '0') + "/" + Ano;
             }
             else
             {
-                sMes = Mes + 1 + "" ?? "";
+                sMes = (Mes + 1).ToString();
                 DateTime.TryParse("01/" + sMes.PadLeft(2, '0') + "/" + Ano, out DateTime Data1);
-                Opcao = Data1.AddDays(-1).ToString("dd/MM/yyyy") + "" ?? "";
+                Opcao = Data1.AddDays(-1).ToString("dd/MM/yyyy");
             }
             return Opcao;
         }
