@@ -165,8 +165,7 @@ namespace AppFarmaDig
             {
                 if (js.IndexOf("}]") >= 0)
                 {
-                    var Pedido = new PedidosDTO[0];
-                    Pedido = Funcoes.RetObj<PedidosDTO[]>(js);
+                    var Pedido = Funcoes.RetObj<PedidosDTO[]>(js);
 
                     if (Pedido != null)
                     {
@@ -800,9 +799,7 @@ namespace AppFarmaDig
                 {
                     try
                     {
-                        var base64 = atualizacao.Dados;
-
-                        Funcoes.DecodeBase64ATZ(base64, myPath + "\\AppFarmaDig.zip");
+                        Funcoes.DecodeBase64ATZ(atualizacao.Dados, myPath + "\\AppFarmaDig.zip");
                         Pause(1);
 
                         if (File.Exists(myPath + "\\" + "Atz.txt"))

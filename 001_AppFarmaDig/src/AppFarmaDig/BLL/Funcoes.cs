@@ -122,16 +122,14 @@ namespace AppFarmaDig.BLL
         public static bool ValidaEmail(this string eEmail)
         {
             Regex regex = new Regex(@"^[A-Za-z0-9](([_.-]?[a-zA-Z0-9]+)*)@([A-Za-z0-9]+)(([.-]?[a-zA-Z0-9]+)*)([.][A-Za-z]{2,4})$");
-            Match match = regex.Match(eEmail);
-            return match.Success;
+            return regex.Match(eEmail).Success;
         }
         #endregion
 
 
         public static bool Isdate(string data)
         {
-            DateTime retorno = new DateTime();
-            return System.DateTime.TryParse(data, out retorno);
+            return DateTime.TryParse(data, out _);
         }
 
         public static bool IsNumeric(Char key)
@@ -144,8 +142,7 @@ namespace AppFarmaDig.BLL
         {
             decimal vResult = 0;
             decimal.TryParse(strValor.Replace(".", ","), out vResult);
-            string Valor = string.Format("{0:N}", vResult);
-            return Valor;
+            return string.Format("{0:N}", vResult);
         }
         #endregion
 
@@ -162,16 +159,14 @@ namespace AppFarmaDig.BLL
         {
             int Restante = texto.Length - inicio;
             if (quant > Restante) quant = Restante + 1;
-            string Txt = texto != "" ? texto.Substring(inicio - 1, quant) : "";
-            return Txt;
+            return texto != "" ? texto.Substring(inicio - 1, quant) : "";
         }
         #endregion
 
         #region Right 
         public static string Right(this string texto, int quant)
         {
-            string Txt = texto.Substring(texto.Length - quant);
-            return Txt;
+            return texto.Substring(texto.Length - quant);
         }
         #endregion
 
@@ -600,16 +595,12 @@ namespace AppFarmaDig.BLL
 
         public static T RetObj<T>(string json)
         {
-            JsonSerialize SJson = new JsonSerialize();
-            T retObj = SJson.ConverteJSonParaObject<T>(json);
-            return retObj;
+            return new JsonSerialize().ConverteJSonParaObject<T>(json);
         }
 
         public static string RetJson(PedidosDTO objPed)
         {
-            JsonSerialize SJson = new JsonSerialize();
-            string retJson = SJson.ConverteObjectParaJSon<PedidosDTO>(objPed);
-            return retJson;
+            return new JsonSerialize().ConverteObjectParaJSon<PedidosDTO>(objPed);
         }
 
         public static void CriaAtalho()

@@ -84,8 +84,7 @@ namespace AppFarmaDig.BLL
         public static string RetProdutosNovos()
         {
             OperacoesBD Banco = new OperacoesBD(Param.servidor, "MCDados", "appuser", "<db-password>");
-            DataTable DTResult = new DataTable();
-            List<ProdutoEnvDTO> produtos = new List<ProdutoEnvDTO>();
+            DataTable DTResult;
             string jSon = "";
             string distrType = "";
 
@@ -116,7 +115,6 @@ namespace AppFarmaDig.BLL
                         decimal Descto;
                         decimal DesctoMax;
                         decimal DesctoClasse;
-                        var Ean_code = "";
 
                         string tipo = DTResult.Rows[i].Field<string>("Tipo");
                         // Sngpc code "1" maps to presentation, "2" to retention, and anything else
@@ -172,9 +170,7 @@ namespace AppFarmaDig.BLL
                         prod.img_photo = "";
                         
                         //Pegando CodigoBarras
-                        Ean_code = DTResult.Rows[i].Field<string>("Codbarras");
-
-                        prod.ean_code = Ean_code;
+                        prod.ean_code = DTResult.Rows[i].Field<string>("Codbarras");
                         prod.manufacturer = Funcoes.RemoveAcentos(DTResult.Rows[i].Field<string>("Fabricante"));
                         prod.product_description = Funcoes.RemoveAcentos(DTResult.Rows[i].Field<string>("Descricao"));
                         prod.product_name = Funcoes.RemoveAcentos(DTResult.Rows[i].Field<string>("Descricao"));
@@ -226,7 +222,7 @@ namespace AppFarmaDig.BLL
             OperacoesBD Banco = new OperacoesBD(Param.servidor, "MCDados", "appuser", "<db-password>");
             List<ProdutoPutDTO> listaProdutos = new List<ProdutoPutDTO>();
             ProdutoPutDTO produto;
-            DataTable DTResult = new DataTable();
+            DataTable DTResult;
             dtInicio = DateTime.Parse(Param.dtUltAtualiz);
             string selJoin = "";
             string selWhere = "";
@@ -396,9 +392,7 @@ namespace AppFarmaDig.BLL
         {
             int pedido = pedidoAtual;
             JsonSerialize Json = new JsonSerialize();
-            ProdutoPutDTO produto = new ProdutoPutDTO();
-
-            produto = Json.ConverteJSonParaObject<ProdutoPutDTO>(jSon);
+            ProdutoPutDTO produto = Json.ConverteJSonParaObject<ProdutoPutDTO>(jSon);
 
             try
             {
@@ -406,7 +400,7 @@ namespace AppFarmaDig.BLL
                 {
                     // The product id in the URL is read back from the same JSON that is sent as the
                     // body.
-                    string url = Param.endPoint + "/product/" + produto.id; ;
+                    string url = Param.endPoint + "/product/" + produto.id;
                     client.DefaultRequestHeaders.Add("Authorization", "Bearer " + Param.tokenAcesso);
                     var content = new StringContent(jSon, System.Text.Encoding.UTF8, "application/json");
                     content.Headers.ContentType = new MediaTypeHeaderValue("application/json");
