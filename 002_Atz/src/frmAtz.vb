@@ -186,7 +186,7 @@ Public Class frmAtz
                     If Programa = "RENTERIASist" And vlMeuComputador <> vlComputador Then
 
                         ' Copia o RenteriaSist para o servidor
-                        vlShare = ("\\" & vlComputador & "\RENTERIASist")
+                        vlShare = "\\" & vlComputador & "\RENTERIASist"
 
                         If System.IO.File.Exists(vlShare & "\" & Programa & ".old") Then
                             Call System.IO.File.Delete(vlShare & "\" & Programa & ".old")
@@ -278,7 +278,7 @@ Public Class frmAtz
 
         Dim strVetTotal() As String = strVet.Split(CChar(Sep))
         If Pos > UBound(strVetTotal) Then Return ""
-        Return strVetTotal(Pos).ToString()
+        Return strVetTotal(Pos)
 
     End Function
 

@@ -329,7 +329,7 @@ namespace AppFarmaDig.BLL
                 {
                     if (itens[i] != null)
                     {
-                        string fdig = itens[i].id.ToString();
+                        string fdig = itens[i].id;
                         double total = (double.Parse(itens[i].price) * (int.Parse(itens[i].quant_vendida)));
 
                         string vsql_ret = "SELECT RTRIM(Cod_prod), Codbarras, Descricao, Unidade, Ncm, Cst, Cest, Cfop, Icms, Classe, Subclasse, Fabricante, RTRIM(Pcusto), RTRIM(Pvenda), RTRIM(Desconto), RTRIM(UsoCont), RTRIM(Qt_tot_un), RTRIM(Lista), RTRIM(FatorImpostoF), RTRIM(FatorImpostoE) FROM Produto WHERE CodFDig = '" + fdig.Replace("'", "''") + "'" ;
@@ -358,8 +358,8 @@ namespace AppFarmaDig.BLL
                         p[i].lista = PosVt(reader, 17, '|');
                         p[i].fatorimpostof = PosVt(reader, 18, '|');
                         p[i].fatorimpostoe = PosVt(reader, 19, '|');
-                        p[i].quantidade = itens[i].quant_vendida.ToString();
-                        p[i].qtdiaria = (int.Parse(itens[i].quant_diaria) > 0? itens[i].quant_diaria : "1").ToString();
+                        p[i].quantidade = itens[i].quant_vendida;
+                        p[i].qtdiaria = int.Parse(itens[i].quant_diaria) > 0? itens[i].quant_diaria : "1";
                         p[i].total = total.ToString();
                     }
                     else
@@ -488,11 +488,11 @@ namespace AppFarmaDig.BLL
                     {
                         if (j < tabela.Columns.Count - 1)
                         {
-                            JSONString.Append("\"" + tabela.Columns[j].ColumnName.ToString() + "\":" + Newtonsoft.Json.JsonConvert.ToString(tabela.Rows[i][j].ToString()) + ",");
+                            JSONString.Append("\"" + tabela.Columns[j].ColumnName + "\":" + Newtonsoft.Json.JsonConvert.ToString(tabela.Rows[i][j].ToString()) + ",");
                         }
                         else if (j == tabela.Columns.Count - 1)
                         {
-                            JSONString.Append("\"" + tabela.Columns[j].ColumnName.ToString() + "\":" + Newtonsoft.Json.JsonConvert.ToString(tabela.Rows[i][j].ToString()));
+                            JSONString.Append("\"" + tabela.Columns[j].ColumnName + "\":" + Newtonsoft.Json.JsonConvert.ToString(tabela.Rows[i][j].ToString()));
                         }
                     }
                     if (i == tabela.Rows.Count - 1)
