@@ -203,7 +203,7 @@ namespace AppFarmaDig
 
             if (ativar)
             {
-                base.Show();
+                Show();
                 alerta.Play();
             }
             else
@@ -279,7 +279,7 @@ namespace AppFarmaDig
 
         private void MnuVisualizar_Click(object sender, EventArgs e)
         {
-            base.Show();
+            Show();
         }
 
         private void MnuFechar_Click(object sender, EventArgs e)
@@ -298,7 +298,7 @@ namespace AppFarmaDig
             if (ret == dt)
             {
                 Close();
-                base.Dispose();
+                Dispose();
                 Application.Exit();
             }
             else
@@ -334,7 +334,7 @@ namespace AppFarmaDig
                 MessageBox.Show("Pasta do Sistema DMaster Farma Não Localizada", "Configurações",
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 Close();
-                base.Dispose();
+                Dispose();
                 Application.Exit();
             }
             else
@@ -352,7 +352,7 @@ namespace AppFarmaDig
                     LblInfo.Text = "Servidor Não Acessível: " + Param.servidor;
                     Pause(5);
                     Close();
-                    base.Dispose();
+                    Dispose();
                     Application.Exit();
                 }
                 else
@@ -361,7 +361,7 @@ namespace AppFarmaDig
                     if (cfg == null)
                     {
                         Close();
-                        base.Dispose();
+                        Dispose();
                         Application.Exit();
                     }
                     else
@@ -376,13 +376,13 @@ namespace AppFarmaDig
                         if (!VerificaArquivos())
                         {
                             Close();
-                            base.Dispose();
+                            Dispose();
                             Application.Exit();
                         }
                         else if (!VerificaCadastros(BD))
                         {
                             Close();
-                            base.Dispose();
+                            Dispose();
                             Application.Exit();
                         }
                         else
@@ -816,7 +816,7 @@ namespace AppFarmaDig
 
                         System.Diagnostics.Process.Start(Path.Combine(myPath, "Atz.exe"));
                         Close();
-                        base.Dispose();
+                        Dispose();
                         Application.Exit();
                         return;
                     }
@@ -875,7 +875,7 @@ namespace AppFarmaDig
                 MessageBox.Show(this, "O Aplicativo Deverá Ser Reiniciado",
                     "App Farmácia Digital", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 Close();
-                base.Dispose();
+                Dispose();
                 Application.Exit();
             }
             else
