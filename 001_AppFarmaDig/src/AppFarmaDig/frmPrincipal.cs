@@ -77,9 +77,9 @@ namespace AppFarmaDig
                             {
                                 if (ret.IndexOf("cod_drugstore") >= 0)
                                 {
-                                    var codigo = OperacoesProds.AtualizaInclusoes(ret);
+                                    var qtdProd = OperacoesProds.AtualizaInclusoes(ret);
 
-                                    if (codigo == 0)
+                                    if (qtdProd == 0)
                                     {
                                         mensagem = "Ocorrou Um Erro Nenhum Produto Foi Atualizado";
                                         Funcoes.CriaLog("inclusao", mensagem);
@@ -89,7 +89,7 @@ namespace AppFarmaDig
                                     }
                                     else
                                     {
-                                        mensagem = "Último Envio " + codigo + " PRODUTOS NOVOS" +
+                                        mensagem = "Último Envio " + qtdProd + " PRODUTOS NOVOS" +
                                                    "\rEm: " + DateTime.Now.ToString();
                                         Funcoes.CriaLog("inclusao", mensagem);
                                         LblInfo.Text = mensagem;

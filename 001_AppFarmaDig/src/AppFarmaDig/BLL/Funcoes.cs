@@ -187,8 +187,8 @@ namespace AppFarmaDig.BLL
         #region PosVet vet|vet|Vet Retorna a posicao de um vetor
         public static string PosVt(this string strDados, int Pos, char Sep = '|')//Retorna a posicao de um vetor
         {
-            string[] vazioVet = strDados.Split(Sep);
-            if (vazioVet.Count() >= (Pos + 1)) return vazioVet[Pos];
+            string[] vetor = strDados.Split(Sep);
+            if (vetor.Count() >= (Pos + 1)) return vetor[Pos];
 
             return "";
         }
@@ -226,14 +226,14 @@ namespace AppFarmaDig.BLL
 
         public static string RecuperaIpRemoto(string Cnpj) //Recupera o Ip Publico do Cliente
         {
-            OperacoesBD AcessODBC = new OperacoesBD("www.rallalin.example", "Rallalin", ConfigurationManager.AppSettings["UsuarioWeb"], ConfigurationManager.AppSettings["SenhaWeb"]);
+            OperacoesBD Banco = new OperacoesBD("www.rallalin.example", "Rallalin", ConfigurationManager.AppSettings["UsuarioWeb"], ConfigurationManager.AppSettings["SenhaWeb"]);
 
             string vRetornoHost = "";
             if (VerificaHost("www.rallalin.example"))
             {
                 Cnpj = Cnpj.Replace(".", "").Replace("/", "").Replace("-", "").RetMask();
                 string Vsql = "SELECT Ip FROM IpClientes WHERE Cnpj = " + Cnpj;
-                vRetornoHost = AcessODBC.ExecutaSqlRet(Vsql);
+                vRetornoHost = Banco.ExecutaSqlRet(Vsql);
             }
             return vRetornoHost;
         }
@@ -291,14 +291,14 @@ namespace AppFarmaDig.BLL
 
          internal static void GravaPedido(PedidosDTO pd)
         {
-            OperacoesBD AcessODBC = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
+            OperacoesBD Banco = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
             try
             {
                 //Verificar se Pedido Existe
 
                 int numPed = pd.numero;
                 string vSql = "SELECT COUNT(*) FROM PedOnLine WHERE NumPed = '" + numPed.ToString() + "' AND Integracao = 'FDIGITAL'";
-                vSql = AcessODBC.ExecutaSqlRet(vSql);
+                vSql = Banco.ExecutaSqlRet(vSql);
 
                 if (int.Parse(vSql) > 0) return;
 
@@ -306,7 +306,7 @@ namespace AppFarmaDig.BLL
                 DateTime dtEmissaoPedido = DateTime.Parse(pd.emissao);
 
                 vSql = "INSERT INTO PedOnLine (NumPed, Numvenda, Json, Data, Situacao, Atendente, Integracao) VALUES (" + numPed.ToString() + ",0,'" + _jsonPedido.Replace("'", "''") + "','" + dtEmissaoPedido.ToString("s") + "','Pendente',0,'FDIGITAL')";
-                int resSql = AcessODBC.ExecutaSql(vSql, '|');
+                int resSql = Banco.ExecutaSql(vSql, '|');
                 if (resSql == 0)
                     throw new Exception("Erro ao Gravar Pedido: " + numPed.ToString());
 
@@ -320,7 +320,7 @@ namespace AppFarmaDig.BLL
 
         private static ProdutoDTO[] RetornaProduto(PedidosDTO._itens[] itens)
         {
-            OperacoesBD AcessODBC = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
+            OperacoesBD Banco = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
             ProdutoDTO[] p = new ProdutoDTO[itens.Length];
 
             try
@@ -334,7 +334,7 @@ namespace AppFarmaDig.BLL
 
                         string vsql_ret = "SELECT RTRIM(Cod_prod), Codbarras, Descricao, Unidade, Ncm, Cst, Cest, Cfop, Icms, Classe, Subclasse, Fabricante, RTRIM(Pcusto), RTRIM(Pvenda), RTRIM(Desconto), RTRIM(UsoCont), RTRIM(Qt_tot_un), RTRIM(Lista), RTRIM(FatorImpostoF), RTRIM(FatorImpostoE) FROM Produto WHERE CodFDig = '" + fdig.Replace("'", "''") + "'" ;
 
-                    string reader = AcessODBC.RetornaReader(vsql_ret);
+                    string reader = Banco.RetornaReader(vsql_ret);
                     if (reader != "")
                     {
                         p[i] = new ProdutoDTO();
@@ -534,10 +534,10 @@ namespace AppFarmaDig.BLL
                 string iPDmaster = RetornaIpDmaster();
                 if (iPDmaster != "")
                 {
-                    OperacoesBD AcessODBC = new OperacoesBD(iPDmaster, "Rallalin", ConfigurationManager.AppSettings["UsuarioRemoto"], ConfigurationManager.AppSettings["SenhaRemota"]);
+                    OperacoesBD Banco = new OperacoesBD(iPDmaster, "Rallalin", ConfigurationManager.AppSettings["UsuarioRemoto"], ConfigurationManager.AppSettings["SenhaRemota"]);
 
                     string vSql = "SELECT VersaoFarmaDig FROM Parametros";
-                    Versao = AcessODBC.ExecutaSqlRet(vSql);
+                    Versao = Banco.ExecutaSqlRet(vSql);
                 }
             }
             catch (Exception ex)
@@ -561,27 +561,27 @@ namespace AppFarmaDig.BLL
         public static string RetornaIpDmaster() //Retorna o Ip Dedicado do Dmaster do Cliente
         {
            
-            OperacoesBD AcessODBC = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
+            OperacoesBD Banco = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
             string vSql = "SELECT HostMicro FROM Parametros";
-            string Host = AcessODBC.ExecutaSqlRet(vSql);
-            AcessODBC = new OperacoesBD(Host, "Rallalin", ConfigurationManager.AppSettings["UsuarioRemoto"], ConfigurationManager.AppSettings["SenhaRemota"]);
+            string Host = Banco.ExecutaSqlRet(vSql);
+            Banco = new OperacoesBD(Host, "Rallalin", ConfigurationManager.AppSettings["UsuarioRemoto"], ConfigurationManager.AppSettings["SenhaRemota"]);
 
-            bool Tabela = AcessODBC.VerificaBdRemoto(Host); //Passa o IP do Site para Verificar BD
+            bool BdEncontrado = Banco.VerificaBdRemoto(Host); //Passa o IP do Site para Verificar BD
 
             //Se não Encontrar BD Local Procurar Pelo Ip Publico
-            if (!Tabela)
+            if (!BdEncontrado)
             {
                 Host = RecuperaIpRemoto(new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL").ExecutaSqlRet("SELECT Cnpj FROM Empresa")); //Recupera o Ip Publico do Cliente pelo Cnpj da Empresa
                 if (Host.IndexOf(',') < 0) Host = Host + ",1666";
 
-                Tabela = AcessODBC.VerificaBdRemoto(Host);
+                BdEncontrado = Banco.VerificaBdRemoto(Host);
 
                 //Atualiza Parametro Local Para Endereço Remoto
-                if (Tabela)
+                if (BdEncontrado)
                 {
-                    AcessODBC = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
+                    Banco = new OperacoesBD(Param.servidor, "MCDados", "Mcia", "SENHA_LOCAL");
                     vSql = "UPDATE Parametros SET HostMicro = '" + Host.Replace("'", "''") + "'";
-                    AcessODBC.ExecutaSql(vSql, '|');
+                    Banco.ExecutaSql(vSql, '|');
                     //Aguarda 1s Apos Atualizar Parametro no Mcia e Passar ao Window Fazer Login no AppFarma
                     Pause(1);
                 }
