@@ -21,9 +21,9 @@ Public Class frmAtz
         Dim DadosAtz As String = ""
         Dim Programa As String
         Dim vdPath As String
-        Dim vdArquivo As String
-        Dim vdArquivoOld As String
-        Dim vdComplemento As String
+        Dim vdUsuario As String
+        Dim vdDescricao As String
+        Dim vdSenha As String
         Dim vlComputador As String
         Dim vlShare As String
         Dim vlMeuComputador As String
@@ -46,9 +46,9 @@ Public Class frmAtz
 
         Programa = PosVt(DadosAtz, 0, "!")
         vdPath = PosVt(DadosAtz, 1, "!")
-        vdArquivo = PosVt(DadosAtz, 2, "!")
-        vdComplemento = PosVt(DadosAtz, 3, "!")
-        vdArquivoOld = PosVt(DadosAtz, 4, "!")
+        vdUsuario = PosVt(DadosAtz, 2, "!")
+        vdSenha = PosVt(DadosAtz, 3, "!")
+        vdDescricao = PosVt(DadosAtz, 4, "!")
         vlComputador = PosVt(DadosAtz, 5, "!")
 
         vlMeuComputador = Environment.MachineName
@@ -113,7 +113,7 @@ Public Class frmAtz
                     End If
 
                     ' Baixa o arquivo de atualização
-                    My.Computer.Network.DownloadFile(vdPath, MyPath & "\Atp.zip", vdArquivo, vdComplemento, False, 100000, True, FileIO.UICancelOption.DoNothing)
+                    My.Computer.Network.DownloadFile(vdPath, MyPath & "\Atp.zip", vdUsuario, vdSenha, False, 100000, True, FileIO.UICancelOption.DoNothing)
                     Call Pause(1)
 
                     ' Validação
@@ -131,7 +131,7 @@ Public Class frmAtz
                     ' Deleta o arquivo zip baixado
                     Call System.IO.File.Delete(MyPath & "\Atp.zip")
                 Case Else
-                    LblMens.Text = "<div align='center'><b><font size='+6'>Atualizando o " & vdArquivoOld & "<font color='#B02B2C'> Por Favor Aguarde...</font></font></b></div>"
+                    LblMens.Text = "<div align='center'><b><font size='+6'>Atualizando o " & vdDescricao & "<font color='#B02B2C'> Por Favor Aguarde...</font></font></b></div>"
 
                     Call Pause(1)
 
@@ -144,7 +144,7 @@ Public Class frmAtz
 
                         End If
 
-                        Call My.Computer.Network.DownloadFile(vdPath, MyPath & "\" & Programa & ".zip", vdArquivo, vdComplemento, False, 100000, True, FileIO.UICancelOption.DoNothing)
+                        Call My.Computer.Network.DownloadFile(vdPath, MyPath & "\" & Programa & ".zip", vdUsuario, vdSenha, False, 100000, True, FileIO.UICancelOption.DoNothing)
                         Call Pause(1)
 
 
