@@ -479,7 +479,6 @@ namespace AppFarmaDig.BLL
         public static int AtualizaInclusoes(string json)
         {
             OperacoesBD Banco = new OperacoesBD(Param.servidor, "MCDados", "appuser", "<db-password>");
-            JsonSerialize Json = new JsonSerialize();
             int qtdProd = 0;
 
             // The array is split on "}," by hand. This assumes no value contains brackets or the
